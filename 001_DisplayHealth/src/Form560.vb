@@ -1,4 +1,22 @@
+''' <summary>
+''' Status window Main opens when hardware tables report model 560.
+''' </summary>
 Public Class Form560
+#Region "Variables"
+    Dim model As String
+    Dim serial As String
+    Dim Biosrev As String
+    Dim lineread As String
+    Dim interval As String
+    Dim contents As String
+
+#End Region
+#Region "Changes"
+
+#End Region
+#Region "Subs"
+
+#End Region
     Dim vin0 As Int64
     Dim vin1 As Int64
     Dim vin2 As Int64

@@ -1,4 +1,22 @@
+''' <summary>
+''' Status window Main opens when hardware tables report model 615.
+''' </summary>
 Public Class Form615
+#Region "Variables"
+    Dim model As String
+    Dim serial As String
+    Dim Biosrev As String
+    Dim lineread As String
+    Dim interval As String
+    Dim contents As String
+
+#End Region
+#Region "Changes"
+
+#End Region
+#Region "Subs"
+
+#End Region
 
     Dim vin0 As Long, vin1 As Long, vin2 As Long, vcc As Long, avcc As Long, cpucore As Long
 
@@ -51,6 +69,7 @@ Public Class Form615
 
     Private Sub Display615_630Data()
         ' The factors scale raw readings; for example, a reading of 92 gives 92 * 0.13043 = 12.00.
+        TextBox1.Text = Format(cpucore * 0.008, "0.#0")
         TextBox2.Text = Format(vin0 * 0.13043, "##.#0")
         TextBox3.Text = Format(avcc * 0.03311, "#.#0")
         TextBox4.Text = Format(vcc * 0.03378, "#.#0")

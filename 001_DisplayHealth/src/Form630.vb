@@ -1,4 +1,22 @@
+''' <summary>
+''' Status window Main opens when hardware tables report model 630.
+''' </summary>
 Public Class Form630
+#Region "Variables"
+    Dim model As String
+    Dim serial As String
+    Dim Biosrev As String
+    Dim lineread As String
+    Dim interval As String
+    Dim contents As String
+
+#End Region
+#Region "Changes"
+
+#End Region
+#Region "Subs"
+
+#End Region
 
     Dim vin0 As Long
     Dim vin1 As Long

@@ -54,6 +54,7 @@ Partial Class Form650
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container
+        Dim resources As System.Resources.ResourceManager = New System.Resources.ResourceManager(GetType(Form650))
         Me.Label13 = New System.Windows.Forms.Label
         Me.TextBox12 = New System.Windows.Forms.TextBox
         Me.TextBox8 = New System.Windows.Forms.TextBox
@@ -394,6 +395,7 @@ Partial Class Form650
         Me.Controls.Add(Me.TextBox1)
         Me.Controls.Add(Me.MenuStrip1)
         Me.MainMenuStrip = Me.MenuStrip1
+        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.Name = "Form650"
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen

@@ -1,4 +1,22 @@
+''' <summary>
+''' Status window Main opens when hardware tables report model 650.
+''' </summary>
 Public Class Form650
+#Region "Variables"
+    Dim model As String
+    Dim serial As String
+    Dim Biosrev As String
+    Dim lineread As String
+    Dim interval As String
+    Dim contents As String
+
+#End Region
+#Region "Changes"
+
+#End Region
+#Region "Subs"
+
+#End Region
     Private Sub Form650_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         Me.Text = Me.Text & " 650 v" & version
 
@@ -122,6 +140,17 @@ exit_timeout_for2:
         Timer1.Stop()
         Timer2.Stop()
         GoDoIt()
+    End Sub
+
+    Private Sub Timer2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer2.Tick
+        ' Polls the registry so a new interval saved by the keypad window takes effect.
+        interval = RegRead("interval")
+        If interval * 1000 <> Timer1.Interval Then
+            Timer1.Interval = interval * 1000
+            TextBox12.Text = interval
+            Timer1.Stop()
+            Timer1.Start()
+        End If
     End Sub
 
     Private Sub GoDoIt()

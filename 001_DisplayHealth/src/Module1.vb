@@ -38,7 +38,7 @@ Module Module1
                 Application.Run(Form615)
             Case "630"
                 Application.Run(Form630)
-            Case "560"
+            Case "560", "520"
                 Application.Run(Form560)
             Case "650"
                 Application.Run(Form650)

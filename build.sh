@@ -1,0 +1,32 @@
+#!/usr/bin/env bash
+# Builds the three programs, ChangeInterval and the stand-ins, installs them into the install
+# folder and runs the tests under Xvfb (`--no-tests` skips them). The install folder is
+# "c:/program files/j2 retail systems/health" under this folder: with MONO_IOMAP=all that is
+# what Mono makes of C:\Program Files\J2 Retail Systems\Health when run from here.
+set -euo pipefail
+cd "$(dirname "$0")"
+install="c:/program files/j2 retail systems/health"
+mkdir -p "$install/boards"
+for project in 001_DisplayHealth/src/DisplayHealth.vbproj 003_J2HealthController/src/J2HealthController.vbproj \
+    004_ChangeInterval/src/ChangeInterval.vbproj tests/HealthTests.vbproj; do
+  dotnet build "$project" -c Release -nologo -v q
+done
+for program in 001_DisplayHealth 003_J2HealthController 004_ChangeInterval; do
+  cp -r "$program"/src/bin/Release/net48/. "$install"/
+done
+gcc -shared -fPIC -O2 -Wall -o "$install/libinpout32.so" stubs/inpout32/inpout32.c
+# The icons are blank placeholders.
+cp 001_DisplayHealth/src/Resources/blank.ico "$install/h.ico"
+cp 001_DisplayHealth/src/Resources/blank.ico "$install/health.ico"
+for table in stubs/boards/*.smbios.hex; do
+  xxd -r -p "$table" "$install/boards/$(basename "$table" .hex)"
+done
+cp stubs/boards/*.ports "$install/boards/"
+[ "${1:-}" = --no-tests ] && exit 0
+
+cp "$install/libinpout32.so" tests/bin/Release/net48/
+runner=$(find ~/.nuget/packages/xunit.runner.console/2.9.3 -name xunit.console.exe -path '*net472*')
+home=$(mktemp -d)
+# The tests keep their settings in a registry of their own (Mono's lies under HOME).
+HOME="$home" INPOUT32_PORTS="$PWD/tests/ports.txt" MONO_IOMAP=all \
+  xvfb-run -a -s "-screen 0 1024x768x24" mono "$runner" tests/bin/Release/net48/HealthTests.dll -noshadow -parallel none
