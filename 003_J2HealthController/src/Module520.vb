@@ -180,7 +180,7 @@ Module Module520
         ' Fields are not zero-padded, so 9:05:03 is written as 9:5:3.
         writer.Write(Now.Hour & ":" & Now.Minute & ":" & Now.Second)
         writer.Write(",")
-        writer.Write(RegRead("Voltage 1.5v") & ",")
+        writer.Write(RegRead("Voltage vtt") & ",")
         writer.Write(RegRead("Voltage Core") & ",")
         writer.Write(RegRead("Voltage +3.3v") & ",")
         writer.Write(RegRead("Voltage +5v") & ",")

@@ -1,0 +1,156 @@
+Imports System.IO
+Imports J2_Health_Controller
+
+''' <summary>
+''' The controller's board monitors, started as Main starts them, on data of the tests' making.
+''' </summary>
+Public Class MonitorTests
+    Implements IDisposable
+
+    Public Sub New()
+        ClearSettings()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        StopMonitors()
+    End Sub
+
+    <Fact>
+    Public Sub Monitor225ReadsDmiProbes()
+        UseTable("LC-225", "X", "CPU", Probe(26, 5, 800, 1500, 1200), Probe(26, 7, 3135, 3465, 3312), Probe(26, 8, 4750, 5250, 5040),
+                 Probe(26, 6, 11400, 12600, 12100), Probe(28, 9, 0, 900, 450), Probe(28, 10, 0, 850, 385))
+        StartMonitor()
+        Assert.Equal({"225/425/625", "0.8", "12.6", "90"}, Settings("Model", "Voltage Core MIN", "Voltage 12v MAX", "Temperature CPU Core °C MAX"))
+        Assert.Equal({"1.2", "3.312", "5.04", "12.1", "45", "38.5", "no"},
+                     Settings("Voltage Core", "Voltage +3.3v", "Voltage +5v", "Voltage +12v", "Temperature CPU Core °C", "Temperature System °C", "Out of Range"))
+    End Sub
+
+    <Fact>
+    Public Sub Monitor520ReadsTheSuperIoHardwareMonitor()
+        UseTable("POS", "CN700-8237", "CPU")
+        SetRegister(&H2E, &H2F, &H60, &H2)
+        SetRegister(&H2E, &H2F, &H61, &H90)
+        SetMonitor(&H20, 94, 53, 206, 187, 188, 0, 0, 186, 0, 45, 38)
+        StartMonitor()
+        Assert.Equal("520/560", Setting("Model"))
+        Assert.Equal({"1.50", "0.85", "3.30", "5.01", "12.03", "4.98", "45", "38", "no"},
+                     Settings("Voltage vtt", "Voltage Core", "Voltage +3.3v", "Voltage +5v", "Voltage +12v", "Voltage +5vsb", "Temperature CPU Core °C", "Temperature System °C", "Out of Range"))
+    End Sub
+
+    <Fact>
+    Public Sub Monitor580ReadsTheHardwareMonitorAndSmbus()
+        UseTable("POS", "i852GM", "CPU")
+        SetMonitor(&H60, 70, 70, 206, 187, 198, 35, 219)
+        SetMonitor(&H50, 204, 206)
+        SetRegister(&H503, &H505, &H30, 47)
+        SetRegister(&H503, &H505, &H1, 36)
+        SetRegister(&H503, &H505, &H21, 200)
+        StartMonitor()
+        Assert.Equal("580", Setting("Model"))
+        Assert.Equal({"3.30", "5.00", "12.04", "-12.06", "-4.99", "5.01", "3.30", "1.12", "47", "36", "2457", "no"},
+                     Settings("Voltage +3.3v", "Voltage +5v", "Voltage +12v", "Voltage -12v", "Voltage -5v", "Voltage +5vsb", "Voltage Battery", "Voltage Core",
+                              "Temperature CPU Core °C", "Temperature System °C", "Fan1 RPM", "Out of Range"))
+    End Sub
+
+    <Theory>
+    <InlineData("945GSE", "CPU", "615")>
+    <InlineData("X", "Intel(R) Atom(TM)", "630")>
+    Public Sub Monitor615And630ReadTheHardwareMonitor(ByVal board As String, ByVal processor As String, ByVal model As String)
+        UseTable("POS", board, processor)
+        SetMonitor(32, 150, 92, 151, 148, 116, 210)
+        StartMonitor()
+        Assert.Equal(model, Setting("Model"))
+        Assert.Equal({"1.20", "12.00", "5.00", "5.00", "3.30", "2.50", "no"},
+                     Settings("Voltage Core", "Voltage +12v", "Voltage avcc", "Voltage +5v", "Voltage +3.3v", "Voltage +2.5v", "Out of Range"))
+    End Sub
+
+    <Fact>
+    Public Sub Monitor650ReadsTheEmbeddedControllerAndWritesFirstStartDefaults()
+        UseTable("POS", "X", "CPU")
+        StartMonitor()
+        Assert.Equal({"650", "5", "100", "Off"}, Settings("Model", "interval", "Temperature CPU °C MAX", "File Logging"))
+        Assert.EndsWith(".csv", Setting("LogFileLoc"))
+        Assert.Equal({"45", "38", "5000", "Off", "1.080", "5.00", "3.29", "3.29", "21.3", "yes"},
+                     Settings("Temperature CPU Core °C", "Temperature System °C", "Fan1 RPM", "Fan2 RPM", "Voltage Core", "Voltage +5v", "Voltage +3.3v",
+                              "Voltage +3.3vSB", "Voltage Power Supply", "Out of Range"))
+        Assert.StartsWith("21.3  ", Setting("Out of Range Voltage power supply"))
+    End Sub
+
+    <Fact>
+    Public Sub Monitor680ReadsDmiProbesUnderEitherId()
+        UseTable("POS 680", "X", "CPU", Probe(26, 13, 800, 1500, 1150), Probe(26, 74, 3135, 3465, 3300), Probe(26, 16, 3135, 3465, 3280),
+                 Probe(26, 19, 11400, 12600, 12050), Fan(63, 3000), Fan(34, 2500), Probe(28, 60, 0, 900, 480), Probe(28, 31, 0, 850, 365))
+        StartMonitor()
+        Assert.Equal({"680/480/485", "3.135", "85"}, Settings("Model", "Voltage 3.3vSB MIN", "Temperature System °C MAX"))
+        Assert.Equal({"1.15", "3.3", "3.28", "12.05", "3000", "2500", "48", "36.5", "no"},
+                     Settings("Voltage Core", "Voltage +3.3v", "Voltage +3.3vSB", "Voltage +12v", "Fan1 RPM", "Fan2 RPM", "Temperature CPU Core °C", "Temperature System °C", "Out of Range"))
+    End Sub
+
+    <Fact>
+    Public Sub VoltageBandsAndTheFlagResetOnEveryPass()
+        UseTable("POS", "945GSE", "CPU")
+        RegWrite("interval", 1)
+        ' Core 0.95 is inside "vc" (-25% to +5%), +12v 12.65 outside "v" (5%), +3.3v 5.41 above 5 is never flagged.
+        SetMonitor(32, 119, 97, 151, 148, 190, 210)
+        StartMonitor()
+        Assert.Equal({"yes", Nothing, Nothing}, Settings("Out of Range", "Out of Range 1.2v", "Out of Range +3.3v"))
+        Assert.StartsWith("12.65  ", Setting("Out of Range +12v"))
+        ' Core 0.88 is below "vc", +3.3v 2.85 below "v3.3".
+        SetMonitor(32, 110, 92, 151, 148, 100, 210)
+        NextPass()
+        Assert.StartsWith("0.88  ", Setting("Out of Range 1.2v"))
+        Assert.StartsWith("2.85  ", Setting("Out of Range +3.3v"))
+        SetMonitor(32, 150, 92, 151, 148, 116, 210)
+        NextPass()
+        Assert.Equal("no", Setting("Out of Range"))
+        Assert.NotNull(Setting("Out of Range +12v"))
+    End Sub
+
+    <Fact>
+    Public Sub NegativeVoltageTemperatureAndFanLimits()
+        UseTable("POS", "i852GM", "CPU")
+        RegWrite("interval", 60)
+        ' -12v reads -10.34 (band -12.6 to -11.4), the CPU is at its limit of 90, the system just
+        ' under 85, the fan at 1998 RPM under 2000.
+        SetMonitor(&H60, 70, 70, 206, 187, 198, 30, 219)
+        SetMonitor(&H50, 204, 206)
+        SetRegister(&H503, &H505, &H30, 90)
+        SetRegister(&H503, &H505, &H1, 84)
+        SetRegister(&H503, &H505, &H21, 246)
+        StartMonitor()
+        Assert.StartsWith("-10.34  ", Setting("Out of Range -12v"))
+        Assert.StartsWith("90  ", Setting("Out of Range CPU Temperature"))
+        Assert.StartsWith("1998  ", Setting("Out of Range Fan Speed"))
+        Assert.Equal({Nothing, Nothing, Nothing}, Settings("Out of Range System temperature", "Out of Range -5v", "Model"))
+    End Sub
+
+    <Fact>
+    Public Sub DmiProbesAreFlaggedOutsideTheirOwnLimits()
+        RegWrite("interval", 60)
+        ' Core under its minimum, the CPU at its maximum (flagged only above), the system above.
+        UseTable("POS 680", "X", "CPU", Probe(26, 57, 800, 1500, 700), Probe(28, 60, 0, 900, 900), Probe(28, 86, 0, 850, 860))
+        StartMonitor()
+        Assert.Equal("yes", Setting("Out of Range"))
+        Assert.StartsWith("0.7  ", Setting("Out of Range Voltage Core"))
+        Assert.StartsWith("86  ", Setting("Out of Range System Temperature"))
+        Assert.Null(Setting("Out of Range CPU Core Temperature"))
+    End Sub
+
+    <Fact>
+    Public Sub LogGetsItsHeadingOnlyWhenNew()
+        Dim log As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".csv")
+        UseTable("POS", "CN700-8237", "CPU")
+        SetRegister(&H2E, &H2F, &H60, &H2)
+        SetRegister(&H2E, &H2F, &H61, &H90)
+        SetMonitor(&H20, 94, 53, 206, 187, 188, 0, 0, 186, 0, 45, 38)
+        RegWrite("interval", 1)
+        RegWrite("File Logging", "On")
+        RegWrite("LogFileLoc", log)
+        StartMonitor()
+        WaitUntil(Function() File.Exists(log) AndAlso File.ReadAllLines(log).Length >= 3)
+        Dim lines = File.ReadAllLines(log)
+        Assert.Equal("Date, Time, V1.5, Vcore, V+3.3v, V+5v, V+12v, V5v_sb, CPU temp °C, System temp °C", lines(0))
+        Assert.EndsWith(",1.50,0.85,3.30,5.01,12.03,4.98,45,38", lines(2))
+        Assert.Single(lines, Function(line) line.StartsWith("Date"))
+    End Sub
+End Class
