@@ -153,4 +153,16 @@ Public Class MonitorTests
         Assert.EndsWith(",1.50,0.85,3.30,5.01,12.03,4.98,45,38", lines(2))
         Assert.Single(lines, Function(line) line.StartsWith("Date"))
     End Sub
+
+    <Fact>
+    Public Sub ChangeIntervalReachesTheRunningMonitor()
+        UseTable("POS", "X", "CPU")
+        RegWrite("interval", 5)
+        StartMonitor()
+        Dim keypad As New ChangeInterval.FormKeyPad2
+        keypad.Show()
+        Press(keypad, "2", "OK")
+        Assert.Equal("2", Setting("interval"))
+        WaitUntil(Function() Module1.Interval = 2, 12)
+    End Sub
 End Class

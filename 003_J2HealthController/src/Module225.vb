@@ -254,6 +254,7 @@ Module Module225
         ' immediately.
         If Not (res = Interval) Then
             Interval = res
+            Timer1.Dispose()
             Timer1 = New System.Threading.Timer(Timer1Delegate, Nothing, 0, Interval * 1000)
         End If
 

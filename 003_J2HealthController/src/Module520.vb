@@ -130,6 +130,7 @@ Module Module520
             Interval = newSetting
             ' The new timer also has due time 0, so a changed interval triggers an immediate
             ' reading.
+            Timer1.Dispose()
             Timer1 = New Threading.Timer(Timer1Delegate, Nothing, 0, Interval * 1000) '' Milliseconds
         End If
 

@@ -271,6 +271,7 @@ Module Module580
         If newSetting <> Interval Then ''see if the frequency has been changed
             Interval = newSetting
             ' The new timer has due time 0, so a changed interval triggers an immediate reading.
+            Timer1.Dispose()
             Timer1 = New Threading.Timer(Timer1Delegate, Nothing, 0, Interval * 1000) '' Milliseconds
         End If
 

@@ -49,6 +49,7 @@ Module Module650
         intervalRead = RegRead("interval")
         If intervalRead = Interval Then Exit Sub
         Interval = intervalRead
+        Timer1.Dispose()
         Timer1 = New System.Threading.Timer(Timer1Delegate, Nothing, 0, Interval * 1000)
     End Sub
 

@@ -193,6 +193,7 @@ Module Module680
         If t <> Interval Then
             Interval = t
             ' Replaces Timer1 so the new period takes effect at once.
+            Timer1.Dispose()
             Timer1 = New Threading.Timer(Timer1Delegate, Nothing, 0, Interval * 1000)
         End If
     End Sub
