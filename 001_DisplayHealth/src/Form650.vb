@@ -135,10 +135,9 @@ exit_timeout_for2:
 
 
     Private Sub Timer1_Tick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Timer1.Tick
-        ' GoDoIt restarts both timers, so a tick never overlaps a read and the next interval
-        ' counts from its end.
+        ' GoDoIt restarts Timer1, so a tick never overlaps a read and the next interval counts
+        ' from its end. Timer2, the registry poll, runs on.
         Timer1.Stop()
-        Timer2.Stop()
         GoDoIt()
     End Sub
 
