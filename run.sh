@@ -27,10 +27,10 @@ case $program in
   display)
     # DisplayHealth reads the interval that the controller stores on its first start; where the
     # controller never ran, the controller's default of 5 seconds is stored first.
-    settings="$HOME/.mono/registry/CurrentUser/software/norvora health"
-    if [ ! -e "$settings/values.xml" ]; then
+    settings="$HOME/.config/registry/HKEY_CURRENT_USER/software/norvora health"
+    if [ ! -e "$settings/interval" ]; then
       mkdir -p "$settings"
-      echo '<values><value name="interval" type="int">5</value></values>' > "$settings/values.xml"
+      printf 5 > "$settings/interval"
     fi
     mono "$install/DisplayHealth.exe" ;;
 esac

@@ -51,7 +51,7 @@ Module Board
 
     ''' <summary>Waits for the running monitor's next pass.</summary>
     Sub NextPass()
-        Registry.CurrentUser.CreateSubKey("software\NORVORA Health").DeleteValue("LastUpdate")
+        Registry.CurrentUser.CreateSubKey("software\NORVORA Health").DeleteValue("LastUpdate", False)
         WaitUntil(Function() Setting("LastUpdate") IsNot Nothing)
     End Sub
 

@@ -206,7 +206,7 @@ Public Module Module1
         ' Disabled so the menu cannot be reopened while the modal dialog is up.
         ContextMenuStrip1.Enabled = False
 
-        LogFileLoc = (RegRead("LogFileLoc"))
+        LogFileLoc = (RegRead("logfileloc"))
 
         SaveFileDialog1.FileName = LogFileLoc
         SaveFileDialog1.Title = "Location for Log File"
