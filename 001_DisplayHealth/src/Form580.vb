@@ -9,6 +9,10 @@ Public Class Form580
     Dim lineread As String
     Dim interval As String
     Dim contents As String
+    Dim baseSMBusAddr As Integer = &H500
+    Dim v1, v2, v3, v4, v5, v6, v7, vcorea, vcoreb As Long
+    Dim cputemp, systemp As Integer
+    Dim fanspeed As Long
 
 #End Region
 #Region "Changes"
@@ -29,11 +33,6 @@ Public Class Form580
         Button2.Focus()
         godoit()
     End Sub
-
-    Dim baseSMBusAddr As Integer = &H500
-    Dim v1, v2, v3, v4, v5, v6, v7, vcorea, vcoreb As Long
-    Dim cputemp, systemp As Integer
-    Dim fanspeed As Long
 
     Private Sub godoit()
         Label13.Show()
