@@ -34,6 +34,26 @@ Module Board
         Next
     End Sub
 
+    ''' <summary>A 520/560 board: the Super I/O gives the monitor's base &amp;H290, the monitor VTT 1.50,
+    ''' core 0.85, +3.3v 3.30, +5v 5.01, +12v 12.03, 5v standby 4.98, CPU 45 and system 38.</summary>
+    Sub Use520Board()
+        UseTable("POS", "CN700-8237", "CPU")
+        SetRegister(&H2E, &H2F, &H60, &H2)
+        SetRegister(&H2E, &H2F, &H61, &H90)
+        SetMonitor(&H20, 94, 53, 206, 187, 188, 0, 0, 186, 0, 45, 38)
+    End Sub
+
+    ''' <summary>A 580 board: voltages +3.3v 3.30, +5v 5.00, +12v 12.04, -5v 4.99, 5v standby 5.01,
+    ''' battery 3.30, core 1.12; the -12v register, temperatures and fan count as given.</summary>
+    Sub Use580Board(ByVal minus12v As Integer, ByVal cpu As Integer, ByVal system As Integer, ByVal fanCount As Integer)
+        UseTable("POS", "i852GM", "CPU")
+        SetMonitor(&H60, 70, 70, 206, 187, 198, minus12v, 219)
+        SetMonitor(&H50, 204, 206)
+        SetRegister(&H503, &H505, &H30, cpu)
+        SetRegister(&H503, &H505, &H1, system)
+        SetRegister(&H503, &H505, &H21, fanCount)
+    End Sub
+
     Sub WaitUntil(ByVal done As Func(Of Boolean), Optional ByVal seconds As Integer = 15)
         Dim limit = Now.AddSeconds(seconds)
         Do Until done()

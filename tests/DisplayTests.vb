@@ -63,21 +63,13 @@ Public Class DisplayTests
 
     <Fact>
     Public Sub Window560OpensForThe520BoardAndShowsItsHardwareMonitor()
-        UseTable("POS", "CN700-8237", "CPU")
-        SetRegister(&H2E, &H2F, &H60, &H2)
-        SetRegister(&H2E, &H2F, &H61, &H90)
-        SetMonitor(&H20, 94, 53, 206, 187, 188, 0, 0, 186, 0, 45, 38)
+        Use520Board()
         Assert.Equal({"Form560", "1.50", "0.85", "3.30", "5.01", "12.03", "4.98", "45", "38"}, RunMain())
     End Sub
 
     <Fact>
     Public Sub Window580ShowsTheHardwareMonitorAndSmbus()
-        UseTable("POS", "i852GM", "CPU")
-        SetMonitor(&H60, 70, 70, 206, 187, 198, 35, 219)
-        SetMonitor(&H50, 204, 206)
-        SetRegister(&H503, &H505, &H30, 47)
-        SetRegister(&H503, &H505, &H1, 36)
-        SetRegister(&H503, &H505, &H21, 200)
+        Use580Board(35, 47, 36, 200)
         Assert.Equal({"Form580", "3.30", "5.00", "12.04", "-12.06", "-4.99", "5.01", "3.30", "1.12", "47", "36", "2457"}, RunMain())
     End Sub
 

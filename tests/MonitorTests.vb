@@ -27,10 +27,7 @@ Public Class MonitorTests
 
     <Fact>
     Public Sub Monitor520ReadsTheSuperIoHardwareMonitor()
-        UseTable("POS", "CN700-8237", "CPU")
-        SetRegister(&H2E, &H2F, &H60, &H2)
-        SetRegister(&H2E, &H2F, &H61, &H90)
-        SetMonitor(&H20, 94, 53, 206, 187, 188, 0, 0, 186, 0, 45, 38)
+        Use520Board()
         StartMonitor()
         Assert.Equal("520/560", Setting("Model"))
         Assert.Equal({"1.50", "0.85", "3.30", "5.01", "12.03", "4.98", "45", "38", "no"},
@@ -39,12 +36,7 @@ Public Class MonitorTests
 
     <Fact>
     Public Sub Monitor580ReadsTheHardwareMonitorAndSmbus()
-        UseTable("POS", "i852GM", "CPU")
-        SetMonitor(&H60, 70, 70, 206, 187, 198, 35, 219)
-        SetMonitor(&H50, 204, 206)
-        SetRegister(&H503, &H505, &H30, 47)
-        SetRegister(&H503, &H505, &H1, 36)
-        SetRegister(&H503, &H505, &H21, 200)
+        Use580Board(35, 47, 36, 200)
         StartMonitor()
         Assert.Equal("580", Setting("Model"))
         Assert.Equal({"3.30", "5.00", "12.04", "-12.06", "-4.99", "5.01", "3.30", "1.12", "47", "36", "2457", "no"},
@@ -108,15 +100,10 @@ Public Class MonitorTests
 
     <Fact>
     Public Sub NegativeVoltageTemperatureAndFanLimits()
-        UseTable("POS", "i852GM", "CPU")
         RegWrite("interval", 60)
         ' -12v reads -10.34 (band -12.6 to -11.4), the CPU is at its limit of 90, the system just
         ' under 85, the fan at 1998 RPM under 2000.
-        SetMonitor(&H60, 70, 70, 206, 187, 198, 30, 219)
-        SetMonitor(&H50, 204, 206)
-        SetRegister(&H503, &H505, &H30, 90)
-        SetRegister(&H503, &H505, &H1, 84)
-        SetRegister(&H503, &H505, &H21, 246)
+        Use580Board(30, 90, 84, 246)
         StartMonitor()
         Assert.StartsWith("-10.34  ", Setting("Out of Range -12v"))
         Assert.StartsWith("90  ", Setting("Out of Range CPU Temperature"))
@@ -139,10 +126,7 @@ Public Class MonitorTests
     <Fact>
     Public Sub LogGetsItsHeadingOnlyWhenNew()
         Dim log As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".csv")
-        UseTable("POS", "CN700-8237", "CPU")
-        SetRegister(&H2E, &H2F, &H60, &H2)
-        SetRegister(&H2E, &H2F, &H61, &H90)
-        SetMonitor(&H20, 94, 53, 206, 187, 188, 0, 0, 186, 0, 45, 38)
+        Use520Board()
         RegWrite("interval", 1)
         RegWrite("File Logging", "On")
         RegWrite("LogFileLoc", log)
