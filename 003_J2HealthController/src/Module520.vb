@@ -4,16 +4,6 @@ Imports System.Threading
 
 Module Module520
 
-
-    ''' <summary>
-    ''' Timers are kept in module fields so they stay referenced; a Threading.Timer with no live
-    ''' reference can be collected and stop firing.
-    ''' </summary>
-    Dim Timer1 As Threading.Timer
-    Dim Timer1Delegate As TimerCallback
-    Dim Timer2 As Threading.Timer
-    Dim Timer2Delegate As TimerCallback
-
     Dim vin0 As Long
     Dim vin1 As Long
     Dim vin2 As Long

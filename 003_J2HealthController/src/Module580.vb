@@ -7,14 +7,6 @@ Module Module580
 
     Dim baseSMBusAddr As Integer = 1280 '' 500 in Hex
 
-    ''' <summary>
-    ''' Held in module fields so the timers stay referenced and keep firing.
-    ''' </summary>
-    Dim Timer1 As Threading.Timer
-    Dim Timer1Delegate As TimerCallback
-    Dim Timer2 As Threading.Timer
-    Dim Timer2Delegate As TimerCallback
-
     Dim v1 As Long
     Dim v2 As Long
     Dim v3 As Long

@@ -1,8 +1,4 @@
 Module Module650
-    Dim Timer1 As Threading.Timer
-    Dim Timer1Delegate As System.Threading.TimerCallback
-    Dim Timer2 As Threading.Timer
-    Dim Timer2Delegate As System.Threading.TimerCallback
     Dim heading, LogFile As String
 
 
