@@ -140,7 +140,7 @@ Public Class MonitorTests
 
     <Fact>
     Public Sub ChangeIntervalReachesTheRunningMonitor()
-        UseTable("POS", "X", "CPU")
+        Use580Board(35, 47, 36, 200)
         RegWrite("interval", 5)
         StartMonitor()
         Dim keypad As New ChangeInterval.FormKeyPad2
@@ -148,5 +148,8 @@ Public Class MonitorTests
         Press(keypad, "2", "OK")
         Assert.Equal("2", Setting("interval"))
         WaitUntil(Function() Module1.Interval = 2, 12)
+        ' The reading that was due and the one the change starts at once run one after the other.
+        NextPass()
+        Assert.Equal("2457", Setting("Fan1 RPM"))
     End Sub
 End Class

@@ -241,6 +241,10 @@ Public Module Module1
     Public Timer2 As System.Threading.Timer
     Public Timer2Delegate As TimerCallback
 
+    ' Held while a reading is taken, so the reading that a changed interval starts at once waits
+    ' for the one still running.
+    Public ReadingLock As New Object
+
 
     Private Sub OnPowerChange(ByVal sender As Object, ByVal e As Microsoft.Win32.PowerModeChangedEventArgs)
         Select Case e.Mode

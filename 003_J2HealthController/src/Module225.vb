@@ -244,7 +244,9 @@ Module Module225
 
 #Region "Function Handlers"
     Private Sub Timer1Handler(ByVal state As Object)
-        godoit()
+        SyncLock ReadingLock
+            godoit()
+        End SyncLock
     End Sub
     Private Sub Timer2Handler(ByVal state As Object)
         Dim res As Integer

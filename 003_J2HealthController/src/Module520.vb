@@ -110,7 +110,9 @@ Module Module520
 
 
     Private Sub Timer1Handler(ByVal state As Object)
-        godoit()
+        SyncLock ReadingLock
+            godoit()
+        End SyncLock
     End Sub
 
     Private Sub Timer2Handler(ByVal state As Object)

@@ -166,7 +166,9 @@ Module Module580
     End Sub
 
     Private Sub Timer1Handler(ByVal state As Object)
-        godoit()
+        SyncLock ReadingLock
+            godoit()
+        End SyncLock
     End Sub
 
     Private Sub GetTemps()

@@ -119,7 +119,9 @@ Module Module615
         If RegRead("File Logging") = "On" Then WriteLogFile()
     End Sub
     Private Sub Timer1Handler(ByVal state As Object)
-        godoit()
+        SyncLock ReadingLock
+            godoit()
+        End SyncLock
     End Sub
 
     ''' <summary>

@@ -122,7 +122,9 @@ Module Module630
 
     End Sub
     Private Sub Timer1Handler(ByVal state As Object)
-        godoit()
+        SyncLock ReadingLock
+            godoit()
+        End SyncLock
     End Sub
 
     ''' <summary>

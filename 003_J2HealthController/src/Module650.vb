@@ -34,11 +34,13 @@ Module Module650
     End Sub
 
     Private Sub Timer1Handler(ByVal state As Object)
-        WriteRegValues()
-        ' This runs after WriteRegValues because the log reads back the values just stored.
-        If RegRead("File Logging") = "On" Then
-            WriteLogFile()
-        End If
+        SyncLock ReadingLock
+            WriteRegValues()
+            ' This runs after WriteRegValues because the log reads back the values just stored.
+            If RegRead("File Logging") = "On" Then
+                WriteLogFile()
+            End If
+        End SyncLock
     End Sub
     Private Sub Timer2Handler(ByVal state As Object)
         Dim intervalRead As Integer

@@ -186,7 +186,9 @@ Module Module680
         End Select
     End Sub
     Private Sub Timer1Handler(ByVal state As Object)
-        godoit()
+        SyncLock ReadingLock
+            godoit()
+        End SyncLock
     End Sub
     Private Sub Timer2Handler(ByVal state As Object)
         Dim t As Integer = RegRead("interval")
