@@ -30,7 +30,7 @@ Module SmbiosTable
         Return Entry(27, id, body)
     End Function
 
-    ''' <summary>System (1), base board (2) and processor (4) entries, the probes, the end.</summary>
+    ''' <summary>System (1), base board (2, none for a board of Nothing) and processor (4) entries, the probes, the end.</summary>
     Sub UseTable(ByVal system As String, ByVal board As String, ByVal processor As String, ByVal ParamArray probes As Byte()())
         Dim systemBody(22) As Byte
         systemBody(0) = 1 : systemBody(1) = 2
@@ -38,7 +38,7 @@ Module SmbiosTable
         processorBody(12) = 1
         Dim table As New List(Of Byte)
         table.AddRange(Entry(1, 1, systemBody, "NORVORA", system))
-        table.AddRange(Entry(2, 2, {0, 1, 0, 0}, board))
+        If board IsNot Nothing Then table.AddRange(Entry(2, 2, {0, 1, 0, 0}, board))
         table.AddRange(Entry(4, 3, processorBody, processor))
         For Each p In probes
             table.AddRange(p)

@@ -14,9 +14,9 @@ Public Class DMI
     Dim p As Integer
 
     Dim AtEnd As Boolean = False
-    Dim BBIType2 As String
-    Dim PIType4 As String
-    Dim SIType1 As String
+    Dim BBIType2 As String = ""
+    Dim PIType4 As String = ""
+    Dim SIType1 As String = ""
     Dim Type26 As New ArrayList
     Dim Type27 As New ArrayList
     Dim Type28 As New ArrayList
@@ -87,7 +87,7 @@ Public Class DMI
     Private Sub GetData()
 
         GetSMBios()
-        ExtractParseData()
+        If smbiosdata IsNot Nothing Then ExtractParseData()
 
     End Sub
     Private Sub GetSMBios()
@@ -108,9 +108,10 @@ Public Class DMI
         Try
             ' If several instances are returned, the data from the last one is kept. Only a
             ' ManagementException is caught here.
+            smbiosdata = Nothing
             Dim objCL As New ManagementObjectSearcher("root\WMI", "SELECT * FROM MSSmBios_RawSMBiosTables")
             For Each objMC As ManagementObject In objCL.Get()
-                ' Exits leaving smbiosdata and bsize as they were before this call.
+                ' Exits leaving smbiosdata Nothing, so GetData parses nothing.
                 If objMC("SMBiosData") Is Nothing Then
                     ' MsgBox shows a modal box and blocks the calling thread until it is closed.
                     MsgBox("Error getting SMBios Data", MsgBoxStyle.Critical)
@@ -293,7 +294,10 @@ Public Class DMI
                 data = data & "[Onboard Devices Info] (Type 10)" & vbCrLf
                 GetRaw()
                 pointer = pointer + smbiosdata(pointer + 1) ' read the length of the table
-                If smbiosdata(p + 5) = 1 Then data = data & "  Description String" & tabz(4) & "String1 - " & """" & GetString() & """" & vbCrLf
+                ' Two bytes a device: its type, then its description string.
+                For i = 1 To (smbiosdata(p + 1) - 4) \ 2
+                    If smbiosdata(p + 3 + 2 * i) <> 0 Then data = data & "  Description String" & tabz(4) & "String" & smbiosdata(p + 3 + 2 * i) & " - " & """" & GetString() & """" & vbCrLf
+                Next
                 If smbiosdata(pointer) = 0 And smbiosdata(pointer + 1) = 0 Then pointer = pointer + 1 ' this is meant to look for the end of the end of the last string data
                 data = data & vbCrLf
                 'exit data parse type 10
@@ -312,7 +316,9 @@ Public Class DMI
                 data = data & "[Sys Configuration Opt] (Type 12)" & vbCrLf
                 GetRaw()
                 pointer = pointer + smbiosdata(pointer + 1) ' read the length of the table
-                If smbiosdata(p + 4) = 1 Then data = data & "  " & tabz(5) & "String1 - " & """" & GetString() & """" & vbCrLf
+                For i = 1 To smbiosdata(p + 4)
+                    data = data & "  " & tabz(5) & "String" & i & " - " & """" & GetString() & """" & vbCrLf
+                Next
                 If smbiosdata(pointer) = 0 And smbiosdata(pointer + 1) = 0 Then pointer = pointer + 1 ' this is meant to look for the end of the end of the last string data
                 data = data & vbCrLf
                 'exit data parse type 12
@@ -321,6 +327,7 @@ Public Class DMI
                 GetRaw()
                 pointer = pointer + smbiosdata(pointer + 1) ' read the length of the table
                 If smbiosdata(p + 21) = 1 Then data = data & "  Current Language" & tabz(4) & "String1 - " & """" & GetString() & """" & vbCrLf
+                pointer = p + smbiosdata(p + 1) ' the languages are listed from string 1
                 For i = 1 To smbiosdata(p + 4)
                     data = data & "   Language" & i & tabz(4) & "String" & i & " - " & """" & GetString() & """" & vbCrLf
                 Next
@@ -398,14 +405,16 @@ Public Class DMI
                 GetRaw()
                 pointer = pointer + smbiosdata(pointer + 1) ' read the length of the table
                 ' Each check compares a field with the string number the next in-order read will
-                ' return. If one of them fails, the strings after it are not read either.
-                If smbiosdata(p + 5) = 1 Then data = data & "  Location" & tabz(4) & "String1 - " & """" & GetString() & """" & vbCrLf
-                If smbiosdata(p + 6) = 2 Then data = data & "  Manufactorer" & tabz(4) & "String2 - " & """" & GetString() & """" & vbCrLf
-                If smbiosdata(p + 7) = 3 Then data = data & "  Manufacturer Date" & tabz(4) & "String3 - " & """" & GetString() & """" & vbCrLf
-                If smbiosdata(p + 8) = 4 Then data = data & "  Serial Number" & tabz(4) & "String4 - " & """" & GetString() & """" & vbCrLf
-                If smbiosdata(p + 9) = 5 Then data = data & "  Device Name" & tabz(4) & "String5 - " & """" & GetString() & """" & vbCrLf
-                If smbiosdata(p + 10) = 6 Then data = data & "  SBDS Version" & tabz(4) & "String6 - " & """" & GetString() & """" & vbCrLf
-                If smbiosdata(p + 11) = 7 Then data = data & "  SBDS Device Chemistry" & tabz(4) & "String7 - " & """" & GetString() & """" & vbCrLf
+                ' return. If one of them fails, the strings after it are not shown; GetSarray passes
+                ' over them.
+                If smbiosdata(p + 4) = 1 Then data = data & "  Location" & tabz(4) & "String1 - " & """" & GetString() & """" & vbCrLf
+                If smbiosdata(p + 5) = 2 Then data = data & "  Manufactorer" & tabz(4) & "String2 - " & """" & GetString() & """" & vbCrLf
+                If smbiosdata(p + 6) = 3 Then data = data & "  Manufacturer Date" & tabz(4) & "String3 - " & """" & GetString() & """" & vbCrLf
+                If smbiosdata(p + 7) = 4 Then data = data & "  Serial Number" & tabz(4) & "String4 - " & """" & GetString() & """" & vbCrLf
+                If smbiosdata(p + 8) = 5 Then data = data & "  Device Name" & tabz(4) & "String5 - " & """" & GetString() & """" & vbCrLf
+                If smbiosdata(p + 14) = 6 Then data = data & "  SBDS Version" & tabz(4) & "String6 - " & """" & GetString() & """" & vbCrLf
+                If smbiosdata(p + 20) = 7 Then data = data & "  SBDS Device Chemistry" & tabz(4) & "String7 - " & """" & GetString() & """" & vbCrLf
+                GetSarray()
                 If smbiosdata(pointer) = 0 And smbiosdata(pointer + 1) = 0 Then pointer = pointer + 1 ' this is meant to look for the end of the end of the last string data
                 data = data & vbCrLf
                 'exit data parse type 22
@@ -439,13 +448,13 @@ Public Class DMI
                 Dim Minium As Double
                 Dim Maxium As Double
                 Dim Volts As Double
-                ' Each reading is a little-endian 16-bit value in millivolts, divided by 1000 to
-                ' give volts. For example, bytes 0x1C 0x30 give 28 + 48*256 = 12316, which is
+                ' Each reading is a signed little-endian 16-bit value in millivolts, divided by 1000
+                ' to give volts. For example, bytes 0x1C 0x30 give 28 + 48*256 = 12316, which is
                 ' 12.316 V. The maximum is at 6-7, the minimum at 8-9 and the reading at 20-21.
                 ' All are read through p, so moving pointer earlier does not affect them.
-                Minium = (smbiosdata(p + 8) + smbiosdata(p + 9) * 256) / 1000
-                Maxium = (smbiosdata(p + 6) + smbiosdata(p + 7) * 256) / 1000
-                Volts = (smbiosdata(p + 20) + smbiosdata(p + 21) * 256) / 1000
+                Minium = ProbeValue(8, 1000)
+                Maxium = ProbeValue(6, 1000)
+                Volts = ProbeValue(20, 1000)
                 ' Type26 gets four items per probe, always in this order: the low byte of the
                 ' handle, the minimum, the maximum and the reading. Callers must step through it
                 ' in groups of four.
@@ -506,25 +515,25 @@ Public Class DMI
                 Dim Location = (smbiosdata(p + 5) And &HF)
                 data = data & tabz(5) & "Location = " & Location & vbCrLf
 
-                Dim Tempvalue As Decimal
+                Dim Tempvalue As Double
                 Dim svalue As String
                 Type28.Add(smbiosdata(p + 2))
                 ' Temperatures are stored in tenths of a degree C. For example, bytes 0x2C 0x01
                 ' give 300, which becomes 30.0. Type28 gets four items per probe: the low byte of
                 ' the handle, the minimum (bytes 8-9), the maximum (bytes 6-7) and the reading
                 ' (bytes 20-21).
-                Tempvalue = (smbiosdata(p + 8) + smbiosdata(p + 9) * 256) / 10
+                Tempvalue = ProbeValue(8, 10)
                 svalue = Tempvalue.ToString("0.0")
                 Type28.Add(Tempvalue)
                 data = data & tabz(5) & "Minimum Value = " & svalue & vbCrLf
-                Tempvalue = (smbiosdata(p + 6) + smbiosdata(p + 7) * 256) / 10
+                Tempvalue = ProbeValue(6, 10)
                 svalue = Tempvalue.ToString("0.0")
                 Type28.Add(Tempvalue)
                 data = data & tabz(5) & "Maxium Value = " & svalue & vbCrLf
                 data = data & tabz(5) & "Resolution = " & smbiosdata(p + 10) + smbiosdata(p + 11) * 256 & vbCrLf
                 data = data & tabz(5) & "Tolerance = " & smbiosdata(p + 12) + smbiosdata(p + 13) * 256 & vbCrLf
                 data = data & tabz(5) & "Accuracy = " & smbiosdata(p + 14) + smbiosdata(p + 15) * 256 & vbCrLf
-                Tempvalue = (smbiosdata(p + 20) + smbiosdata(p + 21) * 256) / 10
+                Tempvalue = ProbeValue(20, 10)
                 svalue = Tempvalue.ToString("0.0")
                 Type28.Add(Tempvalue)
                 data = data & tabz(5) & "Degrees C = " & svalue & vbCrLf
@@ -605,13 +614,16 @@ Public Class DMI
                 If smbiosdata(p + 9) = 5 Then data = data & "  Asset Tag" & tabz(4) & "String5 - " & """" & GetString() & """" & vbCrLf
                 If smbiosdata(p + 10) = 6 Then data = data & "  Model Part Number" & tabz(3) & "String6 - " & """" & GetString() & """" & vbCrLf
                 If smbiosdata(p + 11) = 7 Then data = data & "  Revision Level" & tabz(4) & "String7 - " & """" & GetString() & """" & vbCrLf
+                GetSarray()
                 If smbiosdata(pointer) = 0 And smbiosdata(pointer + 1) = 0 Then pointer = pointer + 1 ' this is meant to look for the end of the end of the last string data
                 data = data & vbCrLf
                 'exit data parse type 39
             Case 40
                 data = data & "[Additional Information] (Type 40)" & vbCrLf
                 GetRaw()
-                pointer = pointer + smbiosdata(pointer + 1) + 1
+                pointer = pointer + smbiosdata(pointer + 1) ' read the length of the table
+                GetSarray()
+                If smbiosdata(pointer) = 0 And smbiosdata(pointer + 1) = 0 Then pointer = pointer + 1 ' this is meant to look for the end of the end of the last string data
                 data = data & vbCrLf
                 'exit data parse type 40
             Case 41
@@ -655,6 +667,15 @@ Public Class DMI
         ' throws off every following entry.
         pointer = pointer + 1
     End Sub
+    ''' <summary>
+    ''' A probe's signed little-endian 16-bit value at offset from p, divided by scale; &amp;H8000
+    ''' means unknown and gives NaN.
+    ''' </summary>
+    Private Function ProbeValue(ByVal offset As Integer, ByVal scale As Integer) As Double
+        Dim raw As Short = BitConverter.ToInt16(smbiosdata, p + offset)
+        If raw = Short.MinValue Then Return Double.NaN
+        Return raw / scale
+    End Function
     ''' <summary>
     ''' Only bit 0 of y is tested. Any higher bits are ignored.
     ''' </summary>
