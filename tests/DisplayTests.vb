@@ -109,6 +109,18 @@ Public Class DisplayTests
     End Sub
 
     <Fact>
+    Public Sub IntervalPollKeepsTheIntervalWhileNoSettingsAreStored()
+        UseTable("POS", "945GSE", "CPU")
+        RunMain(Sub(window As Form615)
+                    ClearSettings()
+                    ' The window's Timer2 poll runs every 5 seconds.
+                    Dim polled = Now.AddSeconds(6)
+                    WaitUntil(Function() Now > polled, 8)
+                    Assert.Equal(5000, window.Timer1.Interval)
+                End Sub)
+    End Sub
+
+    <Fact>
     Public Sub KeypadEmptyEntryStoresNothingAndTheReadingsGoOn()
         UseTable("POS", "X", "Intel(R) Atom(TM)")
         RunMain(Sub(window As Form630)

@@ -115,14 +115,17 @@ Public Class Form560
     End Sub
 
     Private Sub Timer2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer2.Tick
-        interval = RegRead("interval")
-        ' A keypad change reaches Timer1 only through this registry poll.
-        If interval * 1000 <> Timer1.Interval Then
-            Timer1.Interval = interval * 1000
-            TextBox12.Text = interval
-            Timer1.Stop()
-            Timer1.Start()
-        End If
+        Try
+            interval = RegRead("interval")
+            ' A keypad change reaches Timer1 only through this registry poll.
+            If interval * 1000 <> Timer1.Interval Then
+                Timer1.Interval = interval * 1000
+                TextBox12.Text = interval
+                Timer1.Stop()
+                Timer1.Start()
+            End If
+        Catch          'if the registry read fails, keep the current interval
+        End Try
     End Sub
 
     Private Sub TextBox12_MouseDown(ByVal sender As Object, _

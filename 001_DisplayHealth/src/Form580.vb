@@ -118,13 +118,16 @@ Public Class Form580
 
     Private Sub Timer2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer2.Tick
         ' Polls the registry so a new interval saved by the keypad window takes effect.
-        interval = RegRead("interval")
-        If interval * 1000 <> Timer1.Interval Then
-            Timer1.Interval = interval * 1000
-            TextBox12.Text = interval
-            Timer1.Stop()
-            Timer1.Start()
-        End If
+        Try
+            interval = RegRead("interval")
+            If interval * 1000 <> Timer1.Interval Then
+                Timer1.Interval = interval * 1000
+                TextBox12.Text = interval
+                Timer1.Stop()
+                Timer1.Start()
+            End If
+        Catch          'if the registry read fails, keep the current interval
+        End Try
     End Sub
 
     Private Sub TextBox12_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TextBox12.MouseDown

@@ -135,15 +135,18 @@ Public Class Form630
 
     Private Sub Timer2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer2.Tick
 
-        interval = RegRead("interval")
+        Try
+            interval = RegRead("interval")
 
-        ' interval is in seconds and Timer1.Interval is in milliseconds, so 5 becomes 5000.
-        If interval * 1000 <> Timer1.Interval Then
-            Timer1.Interval = interval * 1000
-            TextBox12.Text = interval
-            Timer1.Stop()
-            Timer1.Start()
-        End If
+            ' interval is in seconds and Timer1.Interval is in milliseconds, so 5 becomes 5000.
+            If interval * 1000 <> Timer1.Interval Then
+                Timer1.Interval = interval * 1000
+                TextBox12.Text = interval
+                Timer1.Stop()
+                Timer1.Start()
+            End If
+        Catch          'if the registry read fails, keep the current interval
+        End Try
 
     End Sub
 

@@ -122,7 +122,8 @@ exit_timeout_for2:
 
             If (Inp(&H66) And &H2) <> 0 Then
 
-                If i = i + 1 = 8192 Then
+                i = i + 1
+                If i = 8192 Then
                     Label22.Text = "Error"
                     Exit Do
                 End If
@@ -143,13 +144,16 @@ exit_timeout_for2:
 
     Private Sub Timer2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer2.Tick
         ' Polls the registry so a new interval saved by the keypad window takes effect.
-        interval = RegRead("interval")
-        If interval * 1000 <> Timer1.Interval Then
-            Timer1.Interval = interval * 1000
-            TextBox12.Text = interval
-            Timer1.Stop()
-            Timer1.Start()
-        End If
+        Try
+            interval = RegRead("interval")
+            If interval * 1000 <> Timer1.Interval Then
+                Timer1.Interval = interval * 1000
+                TextBox12.Text = interval
+                Timer1.Stop()
+                Timer1.Start()
+            End If
+        Catch          'if the registry read fails, keep the current interval
+        End Try
     End Sub
 
     Private Sub GoDoIt()

@@ -19,10 +19,10 @@ Module Module2
             sReturn = regSubKey.GetValue(key)
         Catch ex As Exception
             sReg(0) = regSubKey.GetValue(key)
-            regKey.Close()
+            regSubKey.Close()
             Return sReg(0)
         End Try
-        regKey.Close()
+        regSubKey.Close()
         Return sReturn
     End Function
     Public Sub WriteToRegistry(ByVal subkey, ByVal key, ByVal write_data)
@@ -31,7 +31,7 @@ Module Module2
         ' works.
         regSubKey = regKey.CreateSubKey(subkey)
         regSubKey.SetValue(key, write_data)
-        regKey.Close()
+        regSubKey.Close()
     End Sub
     Public Function RegRead(ByVal key) As String
         RegRead = ReadFromRegistry("software\NORVORA Health", key)
@@ -46,7 +46,7 @@ Module Module2
         regSubKey = regKey.CreateSubKey(subkey)
         ' False makes deleting an absent value a no-op rather than an error.
         regSubKey.DeleteValue(key, False)
-        regKey.Close()
+        regSubKey.Close()
         Exit Sub
     End Sub
 End Module
