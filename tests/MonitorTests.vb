@@ -139,6 +139,18 @@ Public Class MonitorTests
     End Sub
 
     <Fact>
+    Public Sub ReadingsGoOnWhenTheLogCannotBeWritten()
+        UseTable("POS", "945GSE", "CPU")
+        SetMonitor(32, 150, 92, 151, 148, 116, 210)
+        RegWrite("interval", 1)
+        RegWrite("File Logging", "On")
+        RegWrite("LogFileLoc", Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString(), "log.csv"))
+        StartMonitor()
+        NextPass()
+        Assert.Equal("12.00", Setting("Voltage +12v"))
+    End Sub
+
+    <Fact>
     Public Sub ChangeIntervalReachesTheRunningMonitor()
         Use580Board(35, 47, 36, 200)
         RegWrite("interval", 5)

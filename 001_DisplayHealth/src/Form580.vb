@@ -75,10 +75,12 @@ Public Class Form580
 
     ''' <summary>
     ''' One SMBus read, as Module580 sends it: waits for the bus, sends the command, polls the status
-    ''' until it settles, repeats on an error bit (&amp;HC) and returns the data register.
+    ''' until it settles, repeats on an error bit (&amp;HC), three times at most, and returns the data
+    ''' register.
     ''' </summary>
     Private Function SendCommand(ByVal Command As Integer) As Integer
         Dim status As Integer
+        Dim BusyLoop As Integer = 0
         Do
             status = Inp(baseSMBusAddr + 0)
         Loop While (status And 1) = 1
@@ -91,7 +93,8 @@ Public Class Form580
                 System.Threading.Thread.Sleep(100)
                 status = Inp(baseSMBusAddr + 0)
             Loop While status = 0 OrElse (status And 1) <> 0
-        Loop While (status And &HC) <> 0
+            BusyLoop += 1
+        Loop While (status And &HC) <> 0 AndAlso BusyLoop < 3
         Return Inp(baseSMBusAddr + 5)
     End Function
 

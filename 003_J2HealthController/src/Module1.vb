@@ -24,6 +24,8 @@ Public Module Module1
     Public PIType4 As String
     Public SIType1 As String
     Public Interval As Integer
+    ' The single-instance mutex, held here for the life of the app and closed before a restart.
+    Public mutex As Threading.Mutex
 
     Public Declare Function Inp Lib "inpout32.dll" Alias "Inp32" (ByVal PortAddress As Integer) As Integer
     Public Declare Sub Outp Lib "inpout32.dll" Alias "Out32" (ByVal PortAddress As Integer, ByVal Value As Integer)
@@ -33,7 +35,7 @@ Public Module Module1
 
         ' Named mutex allows one running instance. WaitOne(0) returns at once, so a second copy
         ' ends immediately instead of waiting.
-        Dim mutex As New Threading.Mutex(False, "SINGLE_INSTANCE_APP_MUTEX")
+        mutex = New Threading.Mutex(False, "SINGLE_INSTANCE_APP_MUTEX")
 
         If mutex.WaitOne(0, False) = False Then
             mutex.Close()
@@ -44,8 +46,7 @@ Public Module Module1
         AddHandler SystemEvents.PowerModeChanged, AddressOf OnPowerChange
 
         ' The install path must be set before CreateMenu, because the icons are loaded from it.
-        ' The check is relative to the current drive's root.
-        If System.IO.Directory.Exists("\program files (x86)") Then
+        If System.IO.Directory.Exists("c:\program files (x86)") Then
             path = "c:\program files (x86)\j2 retail systems\health"
         Else : path = "c:\program files\j2 retail systems\health"
         End If
@@ -255,12 +256,17 @@ Public Module Module1
 
             Case PowerModes.Suspend
                 ' A period of 0 makes each timer fire once, immediately, and never again. The
-                ' fields then no longer point to the periodic timers before the restart.
-                Timer1 = New System.Threading.Timer(Timer1Delegate, Nothing, 0, 0)
-                Timer2 = New System.Threading.Timer(Timer2Delegate, Nothing, 0, 0)
+                ' fields then no longer point to the periodic timers before the restart. An unlisted
+                ' model started no timers.
+                If Timer1Delegate IsNot Nothing Then
+                    Timer1 = New System.Threading.Timer(Timer1Delegate, Nothing, 0, 0)
+                    Timer2 = New System.Threading.Timer(Timer2Delegate, Nothing, 0, 0)
+                End If
 
 
                 notifyicon1.Dispose()
+                ' Closed so that the new instance passes the single-instance check.
+                mutex.Close()
                 ' After a suspend the app restarts so readings begin fresh. Resume itself does
                 ' nothing.
                 Application.Restart()

@@ -18,7 +18,7 @@ Module Module2
         Dim subkey_value(0) As String
         subkey_value(0) = ""
         ' Set the registry to the current user's registry settings and the subkey folder
-        regSubKey = regKey.OpenSubKey(subkey)
+        Dim regSubKey As RegistryKey = regKey.OpenSubKey(subkey)
 
         ' Read the value of a key and put that in the updates array for the return
         Try
@@ -27,25 +27,25 @@ Module Module2
             ReadFromRegistry = (regSubKey.GetValue(key))
         Catch ex As Exception
             subkey_value(0) = (regSubKey.GetValue(key))
-            regKey.Close()
+            regSubKey.Close()
             Return subkey_value(0)
         End Try
 
-        regKey.Close()
+        regSubKey.Close()
         Return ReadFromRegistry
     End Function
     ' Writing to the registry, must provide the sudbkey value, the key you want to modify and the data
     Public Sub WriteToRegistry(ByVal subkey, ByVal key, ByVal write_data)
 
         ' Set the registry to the current user's registry settings and the subkey folder
-        regSubKey = regKey.CreateSubKey(subkey)
+        Dim regSubKey As RegistryKey = regKey.CreateSubKey(subkey)
 
         ' Find the key and set its value with the write_data.  If the value does not exist
         ' the setValue function will add the key and assign the value and if it does exist
         ' the setValue function replaces the current value with the write_data
         regSubKey.SetValue(key, write_data)
         ' Close the key
-        regKey.Close()
+        regSubKey.Close()
 
     End Sub
 
@@ -66,13 +66,13 @@ Module Module2
     ''' </summary>
     Public Sub RegDel(ByVal subkey, ByVal key)
         ' Set the registry to the current user's registry settings and the subkey folder
-        regSubKey = regKey.CreateSubKey(subkey)
+        Dim regSubKey As RegistryKey = regKey.CreateSubKey(subkey)
 
         ' Delete a value 
         regSubKey.DeleteValue(key, False)
 
         ' Close the key
-        regKey.Close()
+        regSubKey.Close()
 
 
     End Sub

@@ -106,9 +106,10 @@ Module Module225
                 WriteLogFile()
             End If
         Catch ex As Exception
-            Timer1 = New System.Threading.Timer(Timer1Delegate, Nothing, 0, 0)
-            Timer2 = New System.Threading.Timer(Timer2Delegate, Nothing, 0, 0)
+            Timer1.Dispose()
+            Timer2.Dispose()
             notifyicon1.Dispose()
+            mutex.Close()
             Application.Restart()
 
         End Try

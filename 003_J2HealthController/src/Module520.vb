@@ -134,7 +134,10 @@ Module Module520
         ' The log values are read back from the registry, so the registry must be written before
         ' logging.
         WriteRegValues()
-        If RegRead("File Logging") = "On" Then WriteLogFile()
+        Try
+            If RegRead("File Logging") = "On" Then WriteLogFile()
+        Catch          ' a log file that cannot be written (locked, or its folder gone) misses this row
+        End Try
     End Sub
     Private Sub WriteRegValues()
         ' Reset on every pass and set to "yes" by any failing check below, so it reflects only

@@ -162,7 +162,10 @@ Module Module580
         Get580Voltages()
         GetTemps()
         WriteRegValues()
-        If RegRead("File Logging") = "On" Then WriteLogFile()
+        Try
+            If RegRead("File Logging") = "On" Then WriteLogFile()
+        Catch          ' a log file that cannot be written (locked, or its folder gone) misses this row
+        End Try
     End Sub
 
     Private Sub Timer1Handler(ByVal state As Object)
@@ -188,7 +191,7 @@ Module Module580
             status = Inp(baseSMBusAddr + 0)
         Loop While (status And 1) = 1
         ' The whole transaction is repeated while status bit 2 or 3 (&HC) is set after it
-        ' completes.
+        ' completes, three times at most, since a device that does not answer keeps bit 2 set.
         Do
             '' Clear the status register
             Outp(baseSMBusAddr + 0, &HBF)
@@ -200,9 +203,9 @@ Module Module580
 
             Outp(baseSMBusAddr + 2, &H48)
 
-            ' Polls every 100 ms until the status is nonzero with the busy bit clear. Neither loop
-            ' has a bound, so the call returns only once the status settles, and the timer thread
-            ' waits meanwhile.
+            ' Polls every 100 ms until the status is nonzero with the busy bit clear. Neither this
+            ' loop nor the wait for the bus has a bound, so the call returns only once the status
+            ' settles, and the timer thread waits meanwhile.
             Do
                 System.Threading.Thread.Sleep(100)
 
@@ -210,8 +213,8 @@ Module Module580
 
 
             Loop While status = 0 OrElse (status And 1) <> 0
-
-        Loop While (status And &HC) <> 0
+            BusyLoop += 1
+        Loop While (status And &HC) <> 0 AndAlso BusyLoop < 3
 
 
         '' Put the value of the Data Register into the return value

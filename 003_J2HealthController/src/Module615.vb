@@ -116,7 +116,10 @@ Module Module615
     Private Sub godoit()
         Get615_630Voltages()
         WriteRegValues()
-        If RegRead("File Logging") = "On" Then WriteLogFile()
+        Try
+            If RegRead("File Logging") = "On" Then WriteLogFile()
+        Catch          ' a log file that cannot be written (locked, or its folder gone) misses this row
+        End Try
     End Sub
     Private Sub Timer1Handler(ByVal state As Object)
         SyncLock ReadingLock

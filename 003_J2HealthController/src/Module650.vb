@@ -37,9 +37,12 @@ Module Module650
         SyncLock ReadingLock
             WriteRegValues()
             ' This runs after WriteRegValues because the log reads back the values just stored.
-            If RegRead("File Logging") = "On" Then
-                WriteLogFile()
-            End If
+            Try
+                If RegRead("File Logging") = "On" Then
+                    WriteLogFile()
+                End If
+            Catch          ' a log file that cannot be written (locked, or its folder gone) misses this row
+            End Try
         End SyncLock
     End Sub
     Private Sub Timer2Handler(ByVal state As Object)

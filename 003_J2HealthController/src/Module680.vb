@@ -106,11 +106,12 @@ Module Module680
             WriteRegValues()
             If RegRead("File Logging") = "On" Then WriteLogFile()
         Catch ex As Exception
-            ' Any failure while reading or writing disposes the tray icon and restarts the
-            ' application.
-            Timer1 = New Threading.Timer(Timer1Delegate, Nothing, 0, 0)
-            Timer2 = New Threading.Timer(Timer2Delegate, Nothing, 0, 0)
+            ' Any failure while reading or writing ends the timers, disposes the tray icon and
+            ' restarts the application.
+            Timer1.Dispose()
+            Timer2.Dispose()
             notifyicon1.Dispose()
+            mutex.Close()
             Windows.Forms.Application.Restart()
         End Try
     End Sub
@@ -131,7 +132,7 @@ Module Module680
                 CheckWrite("Voltage +3.3v", a, "v", "+3.3v")
             End If
             If Type26(a) = 16 Then
-                CheckWrite("Voltage +3.3vSB", a, "v", "+3.3v")
+                CheckWrite("Voltage +3.3vSB", a, "v", "+3.3vSB")
             End If
             If Type26(a) = 77 Or Type26(a) = 19 Then
                 CheckWrite("Voltage +12v", a, "v", "+12v")
