@@ -151,6 +151,26 @@ Public Class MonitorTests
     End Sub
 
     <Fact>
+    Public Sub SmbusDeviceErrorEndsTheTransaction()
+        ' The controller runs as a program of its own on the 580 board's files, its SMBus status
+        ' reading a device error on every transaction.
+        Dim install = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../c:/program files/j2 retail systems/health"))
+        Dim ports = Path.GetTempFileName()
+        File.WriteAllLines(ports, File.ReadAllLines(Path.Combine(install, "boards/580.ports")).Select(Function(l) If(l.StartsWith("0x500 "), "0x500 6", l)))
+        Dim home = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
+        Dim start As New ProcessStartInfo("mono", """" & Path.Combine(install, "J2HealthController.exe") & """") With {.UseShellExecute = False, .WorkingDirectory = Path.Combine(install, "../../../..")}
+        start.EnvironmentVariables("HOME") = home
+        start.EnvironmentVariables("INPOUT32_PORTS") = ports
+        start.EnvironmentVariables("SMBIOS_TABLE") = Path.Combine(install, "boards/580.smbios")
+        Dim controller = Process.Start(start)
+        Try
+            WaitUntil(Function() File.Exists(Path.Combine(home, ".config/registry/HKEY_CURRENT_USER/software/norvora health/lastupdate")))
+        Finally
+            controller.Kill()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ChangeIntervalReachesTheRunningMonitor()
         Use580Board(35, 47, 36, 200)
         RegWrite("interval", 5)
