@@ -27,6 +27,8 @@ cp stubs/boards/*.ports "$install/boards/"
 cp "$install/libinpout32.so" tests/bin/Release/net48/
 runner=$(find ~/.nuget/packages/xunit.runner.console/2.9.3 -name xunit.console.exe -path '*net472*')
 home=$(mktemp -d)
-# The tests keep their settings in a registry of their own (Mono's lies under HOME).
+# The tests keep their settings in a registry of their own (Mono's lies under HOME). Some start
+# the controller as a program of its own: with -noreset the X server does not reset when the last
+# of its clients ends, which would refuse the next one.
 HOME="$home" INPOUT32_PORTS="$PWD/tests/ports.txt" MONO_IOMAP=all \
-  xvfb-run -a -s "-screen 0 1024x768x24" mono "$runner" tests/bin/Release/net48/HealthTests.dll -noshadow -parallel none
+  xvfb-run -a -s "-screen 0 1024x768x24 -noreset" mono "$runner" tests/bin/Release/net48/HealthTests.dll -noshadow -parallel none

@@ -1,3 +1,4 @@
+Imports System.IO
 Imports System.Reflection
 Imports System.Threading
 Imports Microsoft.Win32
@@ -74,6 +75,31 @@ Module Board
         Registry.CurrentUser.CreateSubKey("software\NORVORA Health").DeleteValue("LastUpdate", False)
         WaitUntil(Function() Setting("LastUpdate") IsNot Nothing)
     End Sub
+
+    ''' <summary>The install folder that build.sh fills, under the checkout.</summary>
+    Friend ReadOnly Install As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../c:/program files/j2 retail systems/health"))
+
+    ''' <summary>Starts the controller as a program of its own, on a board's table from the install
+    ''' folder and the given ports file, with its settings under home.</summary>
+    Function StartController(ByVal board As String, ByVal ports As String, ByVal home As String) As Process
+        Dim start As New ProcessStartInfo("mono", """" & Path.Combine(Install, "J2HealthController.exe") & """") With {.UseShellExecute = False, .WorkingDirectory = Path.Combine(Install, "../../../..")}
+        start.EnvironmentVariables("HOME") = home
+        start.EnvironmentVariables("INPOUT32_PORTS") = ports
+        start.EnvironmentVariables("SMBIOS_TABLE") = Path.Combine(Install, "boards", board & ".smbios")
+        Return Process.Start(start)
+    End Function
+
+    ''' <summary>The running processes whose HOME is home.</summary>
+    Function ProcessesOf(ByVal home As String) As Integer()
+        Dim ids As New List(Of Integer)
+        For Each folder In Directory.GetDirectories("/proc")
+            Try
+                If File.ReadAllText(Path.Combine(folder, "environ")).Contains("HOME=" & home & vbNullChar) Then ids.Add(CInt(Path.GetFileName(folder)))
+            Catch
+            End Try
+        Next
+        Return ids.ToArray()
+    End Function
 
     ''' <summary>Stops every board monitor's timers, so that no pass runs into the next test.</summary>
     Sub StopMonitors()

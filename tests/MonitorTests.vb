@@ -152,22 +152,37 @@ Public Class MonitorTests
 
     <Fact>
     Public Sub SmbusDeviceErrorEndsTheTransaction()
-        ' The controller runs as a program of its own on the 580 board's files, its SMBus status
-        ' reading a device error on every transaction.
-        Dim install = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../c:/program files/j2 retail systems/health"))
+        ' The SMBus status reads a device error on every transaction.
         Dim ports = Path.GetTempFileName()
-        File.WriteAllLines(ports, File.ReadAllLines(Path.Combine(install, "boards/580.ports")).Select(Function(l) If(l.StartsWith("0x500 "), "0x500 6", l)))
+        File.WriteAllLines(ports, File.ReadAllLines(Path.Combine(Install, "boards/580.ports")).Select(Function(l) If(l.StartsWith("0x500 "), "0x500 6", l)))
         Dim home = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
-        Dim start As New ProcessStartInfo("mono", """" & Path.Combine(install, "J2HealthController.exe") & """") With {.UseShellExecute = False, .WorkingDirectory = Path.Combine(install, "../../../..")}
-        start.EnvironmentVariables("HOME") = home
-        start.EnvironmentVariables("INPOUT32_PORTS") = ports
-        start.EnvironmentVariables("SMBIOS_TABLE") = Path.Combine(install, "boards/580.smbios")
-        Dim controller = Process.Start(start)
+        Dim controller = StartController("580", ports, home)
         Try
             WaitUntil(Function() File.Exists(Path.Combine(home, ".config/registry/HKEY_CURRENT_USER/software/norvora health/lastupdate")))
         Finally
             controller.Kill()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub FailedPassRestartsTheControllerOnce()
+        ' Logging on, into a folder that is not there, fails each pass of the 225 board's monitor.
+        Dim home = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
+        Dim settings = Path.Combine(home, ".config/registry/HKEY_CURRENT_USER/software/norvora health")
+        Directory.CreateDirectory(settings)
+        File.WriteAllText(Path.Combine(settings, "interval"), "1")
+        File.WriteAllText(Path.Combine(settings, "file logging"), "On")
+        File.WriteAllText(Path.Combine(settings, "logfileloc"), Path.Combine(home, "logs", "log.csv"))
+        StartController("225", "", home)
+        Threading.Thread.Sleep(6000)
+        Dim running = ProcessesOf(home).Length
+        ' With the folder there the next pass goes through, and the restarts end.
+        Directory.CreateDirectory(Path.Combine(home, "logs"))
+        Threading.Thread.Sleep(3000)
+        For Each id In ProcessesOf(home)
+            Process.GetProcessById(id).Kill()
+        Next
+        Assert.InRange(running, 1, 2)
     End Sub
 
     <Fact>
