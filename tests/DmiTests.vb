@@ -22,6 +22,17 @@ Public Class DmiTests
     End Sub
 
     <Fact>
+    Public Sub ModelFromASystemEntryWithoutSkuAndFamily()
+        ' The system entry ends after its wake-up type (length 25), as before SMBIOS 2.4.
+        Dim systemBody(20) As Byte
+        systemBody(0) = 1 : systemBody(1) = 2
+        Dim table = IO.Path.GetTempFileName()
+        IO.File.WriteAllBytes(table, Entry(1, 1, systemBody, "NORVORA", "POS 680").Concat(Entry(127, 2, {})).ToArray())
+        Environment.SetEnvironmentVariable("SMBIOS_TABLE", table)
+        Assert.Equal("680", New DMI.DMI().GetModel())
+    End Sub
+
+    <Fact>
     Public Sub ProbesListIdMinimumMaximumReading()
         UseTable("POS", "X", "CPU", Probe(26, 5, 800, 1500, 1200), Fan(63, 3000), Probe(28, 9, 0, 900, 455), Probe(26, 7, 3135, 3465, 3312))
         Dim dmi As New DMI.DMI()

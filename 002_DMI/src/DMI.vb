@@ -172,11 +172,11 @@ Public Class DMI
                 If (sn <> 0) Then data = data & "  Version" & tabz(5) & "String" & sn & " - " & """" & sarray(sn) & """" & vbCrLf
                 sn = smbiosdata(p + 7)
                 If (sn <> 0) Then data = data & "  Serial Number" & tabz(4) & "String" & sn & " - " & """" & sarray(sn) & """" & vbCrLf
-                ' Bytes 25 and 26 are read without comparing them to the entry's length byte.
+                ' Bytes 25 and 26 are used only where the entry's length byte covers them.
                 sn = smbiosdata(p + 25)
-                If (sn <> 0) Then data = data & "  SKU Number" & tabz(4) & "String" & sn & " - " & """" & sarray(sn) & """" & vbCrLf
+                If (sn <> 0 And smbiosdata(p + 1) > 25) Then data = data & "  SKU Number" & tabz(4) & "String" & sn & " - " & """" & sarray(sn) & """" & vbCrLf
                 sn = smbiosdata(p + 26)
-                If (sn <> 0) Then data = data & "  Family" & tabz(5) & "String" & sn & " - " & """" & sarray(sn) & """" & vbCrLf
+                If (sn <> 0 And smbiosdata(p + 1) > 26) Then data = data & "  Family" & tabz(5) & "String" & sn & " - " & """" & sarray(sn) & """" & vbCrLf
                 ' GetUUID reads its bytes from offset 8 relative to p, not from pointer.
                 data = data & "  UUID" & tabz(5) & GetUUID() & vbCrLf
                 If smbiosdata(pointer) = 0 And smbiosdata(pointer + 1) = 0 Then pointer = pointer + 1 ' this is meant to look for the end of the end of the last string data
