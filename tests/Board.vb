@@ -89,6 +89,11 @@ Module Board
         Return Process.Start(start)
     End Function
 
+    ''' <summary>Where the registry stand-in keeps the settings of a program whose HOME is home.</summary>
+    Function SettingsFolder(ByVal home As String) As String
+        Return Path.Combine(home, ".config/registry/HKEY_CURRENT_USER/software/norvora health")
+    End Function
+
     ''' <summary>The running processes whose HOME is home.</summary>
     Function ProcessesOf(ByVal home As String) As Integer()
         Dim ids As New List(Of Integer)

@@ -26,9 +26,7 @@ Public Class DmiTests
         ' The system entry ends after its wake-up type (length 25), as before SMBIOS 2.4.
         Dim systemBody(20) As Byte
         systemBody(0) = 1 : systemBody(1) = 2
-        Dim table = IO.Path.GetTempFileName()
-        IO.File.WriteAllBytes(table, Entry(1, 1, systemBody, "NORVORA", "POS 680").Concat(Entry(127, 2, {})).ToArray())
-        Environment.SetEnvironmentVariable("SMBIOS_TABLE", table)
+        UseTable(Entry(1, 1, systemBody, "NORVORA", "POS 680").Concat(Entry(127, 2, {})).ToArray())
         Assert.Equal("680", New DMI.DMI().GetModel())
     End Sub
 

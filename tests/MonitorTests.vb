@@ -158,7 +158,7 @@ Public Class MonitorTests
         Dim home = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
         Dim controller = StartController("580", ports, home)
         Try
-            WaitUntil(Function() File.Exists(Path.Combine(home, ".config/registry/HKEY_CURRENT_USER/software/norvora health/lastupdate")))
+            WaitUntil(Function() File.Exists(Path.Combine(SettingsFolder(home), "lastupdate")))
         Finally
             controller.Kill()
         End Try
@@ -168,7 +168,7 @@ Public Class MonitorTests
     Public Sub FailedPassRestartsTheControllerOnce()
         ' Logging on, into a folder that is not there, fails each pass of the 225 board's monitor.
         Dim home = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
-        Dim settings = Path.Combine(home, ".config/registry/HKEY_CURRENT_USER/software/norvora health")
+        Dim settings = SettingsFolder(home)
         Directory.CreateDirectory(settings)
         File.WriteAllText(Path.Combine(settings, "interval"), "1")
         File.WriteAllText(Path.Combine(settings, "file logging"), "On")

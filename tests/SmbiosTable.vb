@@ -44,8 +44,13 @@ Module SmbiosTable
             table.AddRange(p)
         Next
         table.AddRange(Entry(127, 4, {}))
+        UseTable(table.ToArray())
+    End Sub
+
+    ''' <summary>A table of the caller's making.</summary>
+    Sub UseTable(ByVal table As Byte())
         Dim file As String = Path.Combine(Path.GetTempPath(), "smbios-" & Guid.NewGuid().ToString())
-        IO.File.WriteAllBytes(file, table.ToArray())
+        IO.File.WriteAllBytes(file, table)
         Environment.SetEnvironmentVariable("SMBIOS_TABLE", file)
     End Sub
 End Module

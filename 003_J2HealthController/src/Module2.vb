@@ -9,7 +9,6 @@ Module Module2
 
     'Register for Current User
     Public regKey As Microsoft.Win32.RegistryKey = Registry.CurrentUser
-    Public regSubKey As RegistryKey
 
     ' Reading in from the registry - must provide a subkey and a key
     ' The subkey is the folder you are accessing and the key is the name of the element in that folder
