@@ -7,17 +7,17 @@ set -euo pipefail
 cd "$(dirname "$0")"
 install="c:/program files/j2 retail systems/health"
 mkdir -p "$install/boards"
-for project in 001_DisplayHealth/src/DisplayHealth.vbproj 003_J2HealthController/src/J2HealthController.vbproj \
-    004_ChangeInterval/src/ChangeInterval.vbproj tests/HealthTests.vbproj; do
+for project in DisplayHealth/DisplayHealth.vbproj J2HealthController/J2HealthController.vbproj \
+    ChangeInterval/ChangeInterval.vbproj tests/HealthTests.vbproj; do
   dotnet build "$project" -c Release -nologo -v q
 done
-for program in 001_DisplayHealth 003_J2HealthController 004_ChangeInterval; do
-  cp -r "$program"/src/bin/Release/net48/. "$install"/
+for program in DisplayHealth J2HealthController ChangeInterval; do
+  cp -r "$program"/bin/Release/net48/. "$install"/
 done
 gcc -shared -fPIC -O2 -Wall -o "$install/libinpout32.so" stubs/inpout32/inpout32.c
 # The icons are blank placeholders.
-cp 001_DisplayHealth/src/Resources/blank.ico "$install/h.ico"
-cp 001_DisplayHealth/src/Resources/blank.ico "$install/health.ico"
+cp DisplayHealth/Resources/blank.ico "$install/h.ico"
+cp DisplayHealth/Resources/blank.ico "$install/health.ico"
 for table in stubs/boards/*.smbios.hex; do
   xxd -r -p "$table" "$install/boards/$(basename "$table" .hex)"
 done
