@@ -26,7 +26,7 @@ Public Class Form560
     Dim temp1 As Int64
     Dim temp2 As Int64
 
-    Private Sub Form3_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Form560_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Text = Text & " 520/560 v" & version
         ' Must run before any GetData call.
         Unlock()
@@ -76,7 +76,6 @@ Public Class Form560
     End Function
 
     Private Sub Unlock()
-        Dim IOport As Byte = &H2E
         ' Un Lock the LPC device
         Outp(&H2E, &H87)
         Outp(&H2E, &H1)
@@ -96,7 +95,7 @@ Public Class Form560
         Outp(&H2F, Inp(&H2F) Or &HF)
     End Sub
 
-    Private Sub Form3_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+    Private Sub Form560_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         If Me.WindowState = FormWindowState.Minimized Then
             Me.Visible = False
             Application.DoEvents()

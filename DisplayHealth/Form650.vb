@@ -27,7 +27,7 @@ Public Class Form650
         Catch
             interval = 5
         End Try
-        TextBox12.Text = CStr(interval)
+        TextBox12.Text = interval
         TextBox12.SelectionStart = 99
         GoDoIt()
         Timer1.Start()

@@ -116,7 +116,6 @@ Module Module225
     End Sub
 
     Public Sub WriteLogFile()
-        Dim counter As Integer
         LogFile = (RegRead("LogFileLoc"))
 
         ' The header is written only when the file is new. Append mode creates the file if needed.

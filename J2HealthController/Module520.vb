@@ -86,8 +86,6 @@ Module Module520
     End Function
 
     Private Sub Unlock()
-        Dim A As Byte
-        A = &H2E
         Outp(&H2E, &H87)
         Outp(&H2E, &H1)
         Outp(&H2E, &H55)
